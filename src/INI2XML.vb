@@ -92,8 +92,8 @@ Public Class INI2XML
                     ' Now parse it into its Key name and its Value.
                     strKeyName = GetToken(strItem, "=", 0)
                     ' The key is the text before the first "="; the value is everything after it,
-                    ' so values may themselves contain "=".
-                    strValue = Right(strItem, Len(strItem) - Len(strKeyName) - 1)
+                    ' so values may themselves contain "=". A line with no "=" gives an empty value.
+                    strValue = Mid(strItem, Len(strKeyName) + 2)
                     ' Write out the key/value pair:
                     objWriter.WriteStartElement("Setting")
                     objWriter.WriteAttributeString("Name", strKeyName)

@@ -41,8 +41,9 @@ static int put(char *buf, int size, int *pos, const char *s, size_t len)
     return 1;
 }
 
-/* Lists the section names of the file (section NULL), or the key=value lines of that section,
-   into buf; returns the characters copied, not counting the last null. */
+/* Lists the section names of the file (section NULL), or the lines of that section, key=value or
+   a line without "=" as it stands, into buf; returns the characters copied, not counting the last
+   null. */
 static int list(const char *section, char *buf, int size, const char *file)
 {
     FILE *f = fopen(file, "r");
@@ -65,13 +66,16 @@ static int list(const char *section, char *buf, int size, const char *file)
                 in = strcasecmp(s, section) == 0;
             else if (!put(buf, size, &pos, s, len))
                 break;
-        } else if (in && (end = strchr(s, '=')) != NULL) {
-            *end = 0;
-            trim(s, &len);
-            value = trim(end + 1, &vlen);
-            s[len] = '=';
-            memmove(s + len + 1, value, vlen);
-            if (!put(buf, size, &pos, s, len + 1 + vlen))
+        } else if (in) {
+            if ((end = strchr(s, '=')) != NULL) {
+                *end = 0;
+                trim(s, &len);
+                value = trim(end + 1, &vlen);
+                s[len] = '=';
+                memmove(s + len + 1, value, vlen);
+                len += 1 + vlen;
+            }
+            if (!put(buf, size, &pos, s, len))
                 break;
         }
     }

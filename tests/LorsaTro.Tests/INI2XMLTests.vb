@@ -16,13 +16,13 @@ Public Class INI2XMLTests
     <Fact>
     Public Sub ConvertWritesSectionsAndSettings()
         Dim root As XElement = ConvertText("; comment" & vbLf & "[Display]" & vbLf & "Width = 800" & vbLf & vbLf &
-                                           "[Empty]" & vbLf & "[Connection]" & vbLf & "Query=a=b" & vbLf)
+                                           "[Empty]" & vbLf & "[Connection]" & vbLf & "Query=a=b" & vbLf & "Flag" & vbLf)
         Assert.Equal("Configuration", root.Name.LocalName)
         Dim sections = root.Elements("Section").ToList()
         Assert.Equal({"Display", "Empty", "Connection"}, sections.Select(Function(s) s.@Name))
         Assert.Equal({"Width=800"}, sections(0).Elements("Setting").Select(Function(s) s.@Name & "=" & s.@Value))
         Assert.Empty(sections(1).Elements())
-        Assert.Equal({"Query=a=b"}, sections(2).Elements("Setting").Select(Function(s) s.@Name & "=" & s.@Value))
+        Assert.Equal({"Query=a=b", "Flag="}, sections(2).Elements("Setting").Select(Function(s) s.@Name & "=" & s.@Value))
     End Sub
 
     <Fact>
