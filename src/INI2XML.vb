@@ -134,13 +134,13 @@ Public Class INI2XML
         Dim intStartToken As Integer = 0
         Dim intCount As Integer
         Dim intRetVal As String
-        intCurPosition = 0
-        intNextPosition = 0
+        intCurPosition = 1 - Len(strDelimiter)
+        intNextPosition = intCurPosition
         intTokenLength = 0
         intCount = Len(strDelimiter)
         For i = 0 To intIndex
-            ' InStr is 1-based; starting at 0 + Len(strDelimiter) begins at position 1 for a
-            ' one-character delimiter.
+            ' InStr is 1-based; the first search begins at position 1, each later one just past
+            ' the last delimiter found.
             intNextPosition = InStr(intNextPosition + intCount, strText, strDelimiter)
             If intNextPosition > 0 Then
                 intStartToken = intCurPosition

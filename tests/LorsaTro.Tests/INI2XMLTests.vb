@@ -50,6 +50,8 @@ Public Class INI2XMLTests
     Public Sub GetTokenReturnsPieceByIndex()
         Assert.Equal("a", INI2XML.GetToken("a=b", "=", 0))
         Assert.Equal("b", INI2XML.GetToken("a=b", "=", 1))
+        Assert.Equal("ab", INI2XML.GetToken("ab" & vbCrLf & "c", vbCrLf, 0))
+        Assert.Equal("c", INI2XML.GetToken("ab" & vbCrLf & "c", vbCrLf, 1))
     End Sub
 
     <Fact>
