@@ -25,7 +25,7 @@ Public Class INI2XML
                                    ByVal strXMLFileName As String) As Boolean
         Dim intSectionNamesChars As Integer = 0
         Dim strSectionNamesList As String = ""
-        Dim intSectionBuffer As Integer
+        Dim intSectionChars As Integer
         Dim intSectionNameIndex As Integer
         Dim strSectionName As String
         Dim strItemList As String
@@ -78,12 +78,12 @@ Public Class INI2XML
                     intBufferSize *= 2
                     strItemList = Space(intBufferSize)
                     ' Get the list of keys and values for the current section.
-                    intSectionBuffer = GetPrivateProfileSection(strSectionName, _
-                                                                strItemList, intBufferSize, _
-                                                                strINIFileName)
+                    intSectionChars = GetPrivateProfileSection(strSectionName, _
+                                                               strItemList, intBufferSize, _
+                                                               strINIFileName)
                     ' Same nSize - 2 truncation signal as for section names; 0 means the section
                     ' returned nothing.
-                    If intSectionBuffer = 0 Or intSectionBuffer < intBufferSize - 2 Then Exit Do
+                    If intSectionChars = 0 Or intSectionChars < intBufferSize - 2 Then Exit Do
                 Loop
                 ' Get the current key/value pair line.
                 intCurrentItemIndex = 0
@@ -132,20 +132,20 @@ Public Class INI2XML
         Dim intNextPosition As Integer
         Dim intTokenLength As Integer
         Dim intStartToken As Integer = 0
-        Dim intCount As Integer
+        Dim intDelimiterLength As Integer
         Dim intRetVal As String
         intCurPosition = 1 - Len(strDelimiter)
         intNextPosition = intCurPosition
         intTokenLength = 0
-        intCount = Len(strDelimiter)
+        intDelimiterLength = Len(strDelimiter)
         For i = 0 To intIndex
             ' InStr is 1-based; the first search begins at position 1, each later one just past
             ' the last delimiter found.
-            intNextPosition = InStr(intNextPosition + intCount, strText, strDelimiter)
+            intNextPosition = InStr(intNextPosition + intDelimiterLength, strText, strDelimiter)
             If intNextPosition > 0 Then
                 intStartToken = intCurPosition
                 intCurPosition = intNextPosition
-                intStartToken = intStartToken + intCount
+                intStartToken = intStartToken + intDelimiterLength
                 intTokenLength = intNextPosition - intStartToken
             Else
                 intStartToken = intCurPosition
@@ -155,7 +155,7 @@ Public Class INI2XML
                 Else
                     intTokenLength = Len(strText)
                 End If
-                intStartToken = intStartToken + intCount
+                intStartToken = intStartToken + intDelimiterLength
                 Exit For
             End If
         Next i
