@@ -2,12 +2,12 @@
 <System.Runtime.InteropServices.ComVisible(True)> _
 Public Class clsDCOCalc
     ''' <summary>
-    ''' One N/H candidate; DivSum is their product, computed only in New.
+    ''' One N/H candidate; DivProduct is their product, computed only in New.
     ''' </summary>
     Private Class DCOHelper
         Private _NDiv As Integer
         Private _HDiv As Integer
-        Private _DivSum As Integer
+        Private _DivProduct As Integer
         Public Property NDiv() As Integer
             Get
                 Return _NDiv
@@ -24,18 +24,18 @@ Public Class clsDCOCalc
                 _HDiv = value
             End Set
         End Property
-        Public Property DivSum() As Integer
+        Public Property DivProduct() As Integer
             Get
-                Return _DivSum
+                Return _DivProduct
             End Get
             Set(ByVal value As Integer)
-                _DivSum = value
+                _DivProduct = value
             End Set
         End Property
         Public Sub New(ByVal NDiv As Integer, ByVal HDiv As Integer)
             Me.NDiv = NDiv
             Me.HDiv = HDiv
-            Me.DivSum = NDiv * HDiv
+            Me.DivProduct = NDiv * HDiv
         End Sub
     End Class
     Private DCOSList As New List(Of DCOHelper)
@@ -54,7 +54,7 @@ Public Class clsDCOCalc
         Next
         ' Ascending by product, ties put the larger HDiv first. Example: 6 x 4 and 4 x 6 both give
         ' 24, so N = 4, H = 6 is found first.
-        DCOSList.Sort(Function(o1 As DCOHelper, o2 As DCOHelper) IIf(o1.DivSum = o2.DivSum, o2.HDiv.CompareTo(o1.HDiv), o1.DivSum.CompareTo(o2.DivSum)))
+        DCOSList.Sort(Function(o1 As DCOHelper, o2 As DCOHelper) IIf(o1.DivProduct = o2.DivProduct, o2.HDiv.CompareTo(o1.HDiv), o1.DivProduct.CompareTo(o2.DivProduct)))
     End Sub
     Public Sub OptimizedFindDCODenum(ByVal Denom As Double, ByRef N As Integer, ByRef H As Integer)
         If DCOSList.Count = 0 Then Throw New Exception("call Initialize DCO First")
@@ -63,7 +63,7 @@ Public Class clsDCOCalc
         Dim p As Integer = Math.Round(Math.Round(Denom, 0, MidpointRounding.AwayFromZero))
         ' In the sorted list the first match has the smallest product not below p; no match gives
         ' N = H = 0.
-        Dim hlp As DCOHelper = DCOSList.Find(Function(o1 As DCOHelper) o1.DivSum >= p)
+        Dim hlp As DCOHelper = DCOSList.Find(Function(o1 As DCOHelper) o1.DivProduct >= p)
         If hlp IsNot Nothing Then
             N = hlp.NDiv
             H = hlp.HDiv
@@ -75,14 +75,14 @@ Public Class clsDCOCalc
     Public Sub FindDCODenom(Denom As Double, ByRef N As Integer, ByRef h As Integer)
         ' H candidates; N candidates are 1 then 2, 4, ... 128, so products reach 1408 and Denom
         ' 100 gives N = 20, H = 5.
-        Dim s() As Byte = {4, 5, 6, 7, 9, 11}
-        Dim t(64) As Byte
-        t(0) = 1
-        For i As Integer = 1 To UBound(t)
-            t(i) = 2 * i
+        Dim HSet() As Byte = {4, 5, 6, 7, 9, 11}
+        Dim NSet(64) As Byte
+        NSet(0) = 1
+        For i As Integer = 1 To UBound(NSet)
+            NSet(i) = 2 * i
         Next i
         ' Each call appends another 390 pairs to the shared list.
-        InitializeDCOCalc(s, t)
+        InitializeDCOCalc(HSet, NSet)
         OptimizedFindDCODenum(Denom, N, h)
     End Sub
 
