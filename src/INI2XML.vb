@@ -133,7 +133,6 @@ Public Class INI2XML
         Dim intTokenLength As Integer
         Dim intStartToken As Integer = 0
         Dim intDelimiterLength As Integer
-        Dim intRetVal As String
         intCurPosition = 1 - Len(strDelimiter)
         intNextPosition = intCurPosition
         intTokenLength = 0
@@ -162,10 +161,9 @@ Public Class INI2XML
         ' After a full loop i is intIndex + 1; an early exit below intIndex means there are too
         ' few pieces.
         If i >= intIndex Then
-            intRetVal = Mid$(strText, intStartToken, intTokenLength)
+            GetToken = Mid$(strText, intStartToken, intTokenLength)
         Else
-            intRetVal = ""
+            GetToken = ""
         End If
-        GetToken = intRetVal
     End Function
 End Class

@@ -50,13 +50,11 @@ Public Class clsBitwise
     End Sub
     Public Function GetInt16(ByRef shrtAr() As Short, ByRef idx As Short) As Short
         Dim bar As Byte()
-        Dim ret As Int16
         bar = BitToByteAr(shrtAr, idx, 16)
-        ret = System.BitConverter.ToInt16(bar, 0)
+        GetInt16 = System.BitConverter.ToInt16(bar, 0)
         ' Moving the shared index past the field lets successive calls read consecutive fields;
         ' the Set methods advance it the same way.
         idx += 16
-        GetInt16 = ret
     End Function
     Public Sub SetInt16(ByRef shrtAr() As Short, ByRef idx As Short, ByVal v As Short)
         Dim bar As Byte()
@@ -67,11 +65,9 @@ Public Class clsBitwise
     End Sub
     Public Function GetSingle(ByRef shrtAr() As Short, ByRef idx As Short) As Single
         Dim bar As Byte()
-        Dim ret As Single
         bar = BitToByteAr(shrtAr, idx, 32)
-        ret = System.BitConverter.ToSingle(bar, 0)
+        GetSingle = System.BitConverter.ToSingle(bar, 0)
         idx += 32
-        GetSingle = ret
     End Function
     Public Sub SetSingle(ByRef shrtAr() As Short, ByRef idx As Short, ByVal v As Single)
         Dim bar As Byte()
