@@ -60,7 +60,7 @@ Public Class clsDCOCalc
         If DCOSList.Count = 0 Then Throw New Exception("call Initialize DCO First")
         ' Halves round away from zero, so 99.5 becomes 100; a value outside Integer range makes
         ' the conversion throw.
-        Dim p As Integer = Math.Round(Math.Round(Denom, 0, MidpointRounding.AwayFromZero))
+        Dim p As Integer = Math.Round(Denom, 0, MidpointRounding.AwayFromZero)
         ' In the sorted list the first match has the smallest product not below p; no match gives
         ' N = H = 0.
         Dim hlp As DCOHelper = DCOSList.Find(Function(o1 As DCOHelper) o1.DivProduct >= p)
